@@ -185,9 +185,9 @@ Public Class CaptureImagePath
         Dim percentaged As Integer = 1 / BatchList.Count * 100
 
         For Each curi As DirectoryInfo In BatchList
-            ' Cancel is checked between batches and between image files, so a cancelled batch can
-            ' be left partly copied.
-            If e.Cancel Then Exit Sub
+            ' A cancel request is checked between batches and between image files, so a cancelled
+            ' batch can be left partly copied. Setting e.Cancel reports the run as cancelled.
+            If worker.CancellationPending Then e.Cancel = True : Exit Sub
             ' Expects FullName to end with the 8-digit hex folder and a backslash, as built in
             ' this class: "...\000000FF\" gives "000000FF".
             Dim CurBatchHex As String = curi.FullName.Substring(curi.FullName.Length - 9, 8).PadLeft(8, "0")
@@ -214,7 +214,7 @@ Public Class CaptureImagePath
                     For Each crand As DirectoryInfo In curi.GetDirectories("*00")
                         If Not NewImageDir.Exists Then NewImageDir.Create()
                         For Each f As FileInfo In crand.GetFiles()
-                            If e.Cancel Then Exit Sub
+                            If worker.CancellationPending Then e.Cancel = True : Exit Sub
                             If f.Exists Then
                                 f.CopyTo(NewImageDir.FullName & "\" & f.Name, True)
                             End If

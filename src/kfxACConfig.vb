@@ -117,7 +117,7 @@ Public Class kfxACConfig
         Return Node
     End Function
     Private Shared Function GetAttributeIfExist(ByVal Node As XmlNode, ByVal AttributeString As String) As String
-        Dim attribute As XmlAttribute = Node.Attributes.Item(AttributeString)
+        Dim attribute As XmlAttribute = Node.Attributes(AttributeString)
         If attribute Is Nothing Then
             Return ""
         Else
