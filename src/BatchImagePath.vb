@@ -85,7 +85,13 @@ Public Class BatchImagePath
             Dim lBatch As New ListViewItem(pubfolder)
             ' Val reads the name as hex, so "1A" gives 26.
             lBatch.SubItems.Add(CStr(Val("&H" & pubfolder)))
-            Dim l As New System.IO.DirectoryInfo(CaptureImagePath.ImagePathFromPubTypesNumber(CInt(Val("&H" & pubfolder))))
+            Dim l As System.IO.DirectoryInfo
+            Try
+                l = New System.IO.DirectoryInfo(CaptureImagePath.ImagePathFromPubTypesNumber(CInt(Val("&H" & pubfolder))))
+            Catch ex As FileNotFoundException
+                ' A .pub folder without its XML has no image directory to list.
+                Continue For
+            End Try
             lBatch.SubItems.Add(l.FullName)
             ' Double-click and both copy buttons read the folder from Tag.
             lBatch.Tag = l

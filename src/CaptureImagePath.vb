@@ -43,13 +43,18 @@ Public Class CaptureImagePath
                 BatchDefIDSans = sysRead("OriginalBatchDefID")
             End If
         End While
-
+        sysConn.Close()
 
         'Get the most current batchdef with a valid full name
-        Dim RetrievedPath As New DirectoryInfo(ImagePathFromPubTypesNumber(BatchDefIDSans) & "\" & ToPaddedHex(BatchIDDecimal) & "\")
+        Dim RetrievedPath As DirectoryInfo = Nothing
+        Try
+            RetrievedPath = New DirectoryInfo(ImagePathFromPubTypesNumber(BatchDefIDSans) & "\" & ToPaddedHex(BatchIDDecimal) & "\")
+        Catch ex As Exception When TypeOf ex Is FileNotFoundException OrElse TypeOf ex Is InvalidCastException
+            ' No catalog row leaves "" for the class number, or the class has no PubTypes XML.
+        End Try
         ' The PubTypes path is only accepted if the folder exists on disk; otherwise the batch's
         ' .mdb is consulted.
-        If RetrievedPath.Exists Then
+        If RetrievedPath IsNot Nothing AndAlso RetrievedPath.Exists Then
             Return RetrievedPath.FullName
         Else
             sysConn.Close()
@@ -130,7 +135,12 @@ Public Class CaptureImagePath
 
         ' Same order as the single-batch lookup, but with no .mdb fallback.
         If r("ImageDir") Is DBNull.Value Then
-            ImageDir = New DirectoryInfo(ImagePathFromPubTypesNumber(r("OriginalBatchDefID")) & "\" & ToPaddedHex(r("ExternalBatchID")) & "\")
+            Try
+                ImageDir = New DirectoryInfo(ImagePathFromPubTypesNumber(r("OriginalBatchDefID")) & "\" & ToPaddedHex(r("ExternalBatchID")) & "\")
+            Catch ex As FileNotFoundException
+                ' No PubTypes XML for the class: the row shows the Not Found text.
+                ImageDir = New DirectoryInfo("\" & ToPaddedHex(r("ExternalBatchID")) & "\")
+            End Try
         Else
             ImageDir = New DirectoryInfo(r("ImageDir") & "\" & ToPaddedHex(r("ExternalBatchID")) & "\")
         End If

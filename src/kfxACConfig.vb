@@ -5,17 +5,23 @@ Imports System.Xml
 ''' </summary>
 Public Class kfxACConfig
     Public Shared Services As New List(Of KofaxService)
+    Private Shared InitFilePath As String = ""
+    ''' <summary>
+    ''' The file given to Init, else the one the registry names.
+    ''' </summary>
     Public Shared ReadOnly Property ACConfigFilePath() As String
         Get
+            If InitFilePath <> "" Then Return InitFilePath
             Return CaptureRegistry.ACConfig
         End Get
     End Property
     Public Shared Sub Init(ByVal FilePath As String)
+        InitFilePath = FilePath
         PopulateServicesFromXml()
     End Sub
     ''' <summary>
     ''' Only the Licensing and BatchNotification groups are read, in file order. A missing attribute
-    ''' is read as "".
+    ''' is read as "", and a missing Port as 0.
     ''' </summary>
     Public Shared Sub PopulateServicesFromXml()
         'Reads the ACConfig and builds out the list of Services
@@ -32,7 +38,7 @@ Public Class kfxACConfig
                 service.Type = servicelist.Key
                 service.Host = GetAttributeIfExist(servicenode, "Host")
                 service.Protocol = GetAttributeIfExist(servicenode, "Protocol")
-                service.Port = GetAttributeIfExist(servicenode, "Port")
+                service.Port = Val(GetAttributeIfExist(servicenode, "Port"))
                 Services.Add(service)
             Next
         Next

@@ -24,6 +24,36 @@ Public Class BatchListTests
     End Sub
 
     <Fact>
+    Public Sub GetBatchImagePathsShowsNotFoundForAClassWithoutPubTypesXml()
+        Dim xml As String = CaptureRegistry.ServerPath & "\PubTypes\00000005.pub\00000005.xml"
+        File.Move(xml, xml & ".bak")
+        Try
+            CaptureImagePath.ImagePathCache.Remove(5)
+            Dim view As New ListView
+            Assert.Equal(4, CaptureImagePath.GetBatchImagePaths(view, New ToolStripProgressBar))
+            Assert.Equal("Not Found: Released, No Images, or Previous Publish of Batch Class", view.Items(2).SubItems(6).Text)
+        Finally
+            File.Move(xml & ".bak", xml)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ClassPathsListsEachPubFolderAndSkipsOneWithoutItsXml()
+        Dim empty As DirectoryInfo = Directory.CreateDirectory(CaptureRegistry.ServerPath & "\PubTypes\00000007.pub")
+        Try
+            Using form As New Global.BatchImagePath.BatchImagePath
+                form.Show()
+                CType(form.Controls.Find("Button1", True)(0), Button).PerformClick()
+                Dim view As ListView = form.Controls.Find("BatchView", True)(0)
+                Dim rows = view.Items.Cast(Of ListViewItem).Select(Function(i) i.Text & "|" & i.SubItems(1).Text & "|" & i.SubItems(2).Text).OrderBy(Function(t) t)
+                Assert.Equal({"00000003|3|" & ServerFolder("\Images\Invoices"), "00000005|5|" & ServerFolder("\Images\Claims")}, rows)
+            End Using
+        Finally
+            empty.Delete()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub GetSingleBatchImagePathTakesTheDatabaseFolderThenPubTypes()
         Assert.Equal(ServerFolder("\Images\Scan\0000001A\"), CaptureImagePath.GetSingleBatchImagePath(26))
         Assert.Equal(ServerFolder("\Images\Invoices\0000001B\"), CaptureImagePath.GetSingleBatchImagePath(27))

@@ -31,6 +31,14 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
+    Public Sub InitReadsAServiceWithoutPortAsPortZero()
+        File.WriteAllText(kfxACConfig.ACConfigFilePath, Original.Replace(" Port=""2425""", ""))
+        kfxACConfig.Init(kfxACConfig.ACConfigFilePath)
+        Assert.Equal(2, kfxACConfig.Services.Count)
+        Assert.Equal(0, kfxACConfig.Services(1).Port)
+    End Sub
+
+    <Fact>
     Public Sub PingedServiceDescribesItself()
         Dim s As KofaxService = Service("Licensing", "127.0.0.1")
         Assert.Equal("Licensing Service on http://127.0.0.1:2430." & vbCrLf, s.ToString())

@@ -24,6 +24,8 @@ Namespace My
             End Try
 
             Debug.Print("Loading assembly from: " & assemblyPath)
+            ' Nothing lets the runtime go on with its own fallback, e.g. for a satellite resource.
+            If Not IO.File.Exists(assemblyPath) Then Return Nothing
 
             Return System.Reflection.Assembly.LoadFile(assemblyPath)
         End Function
@@ -41,7 +43,8 @@ Namespace My
             ' installation.
             Try
                 Dim reg As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Kofax Image Products\Ascent Capture\3.0", False)
-                Dim verKey As Decimal = Decimal.Parse(reg.GetValue("CurrentVersion").ToString)
+                Dim verKey As Decimal = Decimal.Parse(reg.GetValue("CurrentVersion").ToString, Globalization.CultureInfo.InvariantCulture)
+                reg.Close()
                 Debug.Print("Detected Capture version " & verKey)
 
                 If verKey < 7.5 Then
