@@ -29,7 +29,7 @@ Public Class CaptureImagePath
         sysConn.Open()
         Dim sysRead As SqlDataReader = sysCmd.ExecuteReader()
 
-        Dim BatchDefIDSans As String = ""
+        Dim OriginalBatchDefID As String = ""
         ' The first row with a non-null ImageDir wins; other rows only record OriginalBatchDefID,
         ' and the last one read is used below.
         While sysRead.Read()
@@ -40,7 +40,7 @@ Public Class CaptureImagePath
                 Return UsableImageDir.FullName
             Else
                 'This is probably true for all but the last row
-                BatchDefIDSans = sysRead("OriginalBatchDefID")
+                OriginalBatchDefID = sysRead("OriginalBatchDefID")
             End If
         End While
         sysConn.Close()
@@ -48,7 +48,7 @@ Public Class CaptureImagePath
         'Get the most current batchdef with a valid full name
         Dim RetrievedPath As DirectoryInfo = Nothing
         Try
-            RetrievedPath = New DirectoryInfo(ImagePathFromPubTypesNumber(BatchDefIDSans) & "\" & ToPaddedHex(BatchIDDecimal) & "\")
+            RetrievedPath = New DirectoryInfo(ImagePathFromPubTypesNumber(OriginalBatchDefID) & "\" & ToPaddedHex(BatchIDDecimal) & "\")
         Catch ex As Exception When TypeOf ex Is FileNotFoundException OrElse TypeOf ex Is InvalidCastException
             ' No catalog row leaves "" for the class number, or the class has no PubTypes XML.
         End Try
@@ -164,8 +164,7 @@ Public Class CaptureImagePath
             Return ImagePathCache.Item(PubTypesDecimal)
         Else
             Dim PubTypesHex As String = ToPaddedHex(PubTypesDecimal)
-            Dim PubTypesXMLPath As String = ""
-            PubTypesXMLPath = CaptureRegistry.ServerPath & "\PubTypes\" & PubTypesHex & ".pub\" & PubTypesHex & ".xml"
+            Dim PubTypesXMLPath As String = CaptureRegistry.ServerPath & "\PubTypes\" & PubTypesHex & ".pub\" & PubTypesHex & ".xml"
             If Not File.Exists(PubTypesXMLPath) Then Throw New FileNotFoundException("Couldn't find pubtypes xml")
 
             Dim PubTypesXML As New XmlDocument
@@ -189,24 +188,24 @@ Public Class CaptureImagePath
         Dim CopyMode As String = args(2)
 
         Dim i As Integer = 0
-        Dim seed As Integer = 0
+        Dim BatchStartPercent As Integer = 0
 
         ' Each batch's share of 100, stored as an Integer: with 3 batches it is 33.
-        Dim percentaged As Integer = 1 / BatchList.Count * 100
+        Dim BatchPercent As Integer = 1 / BatchList.Count * 100
 
-        For Each curi As DirectoryInfo In BatchList
+        For Each CurBatchDir As DirectoryInfo In BatchList
             ' A cancel request is checked between batches and between image files, so a cancelled
             ' batch can be left partly copied. Setting e.Cancel reports the run as cancelled.
             If worker.CancellationPending Then e.Cancel = True : Exit Sub
             ' Expects FullName to end with the 8-digit hex folder and a backslash, as built in
             ' this class: "...\000000FF\" gives "000000FF".
-            Dim CurBatchHex As String = curi.FullName.Substring(curi.FullName.Length - 9, 8).PadLeft(8, "0")
-            If curi.Exists Then
+            Dim CurBatchHex As String = CurBatchDir.FullName.Substring(CurBatchDir.FullName.Length - 9, 8).PadLeft(8, "0")
+            If CurBatchDir.Exists Then
                 Dim NewImageDir As New DirectoryInfo(Destination.FullName & "\" & CurBatchHex)
 
                 'Copy from batch logs
                 If CopyMode.Contains("Logs") Then
-                    Dim BatchLogDir As New DirectoryInfo(curi.FullName & "\Log")
+                    Dim BatchLogDir As New DirectoryInfo(CurBatchDir.FullName & "\Log")
                     If BatchLogDir.Exists Then
                         If Not NewImageDir.Exists Then NewImageDir.Create()
                         For Each f As FileInfo In BatchLogDir.GetFiles()
@@ -218,22 +217,22 @@ Public Class CaptureImagePath
 
                 'Copy images, stored in child folders
                 If CopyMode.Contains("Tifs") Then
-                    Dim seed2 As Integer = 0
+                    Dim FoldersDone As Integer = 0
                     ' Images sit in subfolders ending in "00" and are all copied into one flat
                     ' folder, so a later file replaces an earlier one with the same name.
-                    For Each crand As DirectoryInfo In curi.GetDirectories("*00")
+                    For Each ImageFolder As DirectoryInfo In CurBatchDir.GetDirectories("*00")
                         If Not NewImageDir.Exists Then NewImageDir.Create()
-                        For Each f As FileInfo In crand.GetFiles()
+                        For Each f As FileInfo In ImageFolder.GetFiles()
                             If worker.CancellationPending Then e.Cancel = True : Exit Sub
                             If f.Exists Then
                                 f.CopyTo(NewImageDir.FullName & "\" & f.Name, True)
                             End If
                         Next
-                        seed2 += 1
+                        FoldersDone += 1
                         ' For batch index 1 of 4 with 2 of 4 subfolders done: 25 + 0.5 * 25 =
                         ' 37.5, which becomes 38 when converted to Integer.
-                        seed = ((i / BatchList.Count) * 100)
-                        worker.ReportProgress(seed + ((seed2 / curi.GetDirectories("*00").Length) * percentaged))
+                        BatchStartPercent = ((i / BatchList.Count) * 100)
+                        worker.ReportProgress(BatchStartPercent + ((FoldersDone / CurBatchDir.GetDirectories("*00").Length) * BatchPercent))
                     Next
                 End If
 
