@@ -56,13 +56,13 @@ Public Class BatchImagePath
                 Process.Start(Environment.ExpandEnvironmentVariables("%systemroot%\explorer.exe"), "/n,/select,""" & d.FullName & """")
             Else
                 'Uh oh, ID in the wrong direction?
-                Dim tmp As String = d.FullName.Substring(d.FullName.Length - 9, 8)
+                Dim batchHex As String = d.FullName.Substring(d.FullName.Length - 9, 8)
                 ' Reads the eight characters before the last one of the path as hex, so "0000001A"
                 ' gives "26". A path under nine characters or a non-hex value throws here.
-                Dim s As String = "" & CLng("&H" & tmp)
-                Debug.Print("Trying to get ImagePath from BatchID: " & s & "/" & tmp)
+                Dim decimalID As String = "" & CLng("&H" & batchHex)
+                Debug.Print("Trying to get ImagePath from BatchID: " & decimalID & "/" & batchHex)
                 ' CInt throws OverflowException for hex values above 7FFFFFFF.
-                d = New DirectoryInfo(CaptureImagePath.GetSingleBatchImagePath(CInt(s)))
+                d = New DirectoryInfo(CaptureImagePath.GetSingleBatchImagePath(CInt(decimalID)))
                 If d.Exists Then
                     Process.Start(Environment.ExpandEnvironmentVariables("%systemroot%\explorer.exe"), "/n,/select,""" & d.FullName & """")
                 Else
@@ -78,23 +78,23 @@ Public Class BatchImagePath
         lvwColumnSorter.SortColumn = 0
 
         BatchView.Items.Clear()
-        Dim cpy As New System.IO.DirectoryInfo(CaptureRegistry.ServerPath & "\PubTypes\")
-        For Each item As DirectoryInfo In cpy.GetDirectories("*.pub")
+        Dim pubTypesDir As New System.IO.DirectoryInfo(CaptureRegistry.ServerPath & "\PubTypes\")
+        For Each item As DirectoryInfo In pubTypesDir.GetDirectories("*.pub")
             ' The "*.pub" filter guarantees a dot, so IndexOf is never -1.
             Dim pubfolder As String = item.Name.Substring(0, item.Name.IndexOf("."))
             Dim lBatch As New ListViewItem(pubfolder)
             ' Val reads the name as hex, so "1A" gives 26.
             lBatch.SubItems.Add(CStr(Val("&H" & pubfolder)))
-            Dim l As System.IO.DirectoryInfo
+            Dim imageDir As System.IO.DirectoryInfo
             Try
-                l = New System.IO.DirectoryInfo(CaptureImagePath.ImagePathFromPubTypesNumber(CInt(Val("&H" & pubfolder))))
+                imageDir = New System.IO.DirectoryInfo(CaptureImagePath.ImagePathFromPubTypesNumber(CInt(Val("&H" & pubfolder))))
             Catch ex As FileNotFoundException
                 ' A .pub folder without its XML has no image directory to list.
                 Continue For
             End Try
-            lBatch.SubItems.Add(l.FullName)
+            lBatch.SubItems.Add(imageDir.FullName)
             ' Double-click and both copy buttons read the folder from Tag.
-            lBatch.Tag = l
+            lBatch.Tag = imageDir
             BatchView.Items.Add(lBatch)
         Next
         BatchView.AutoResizeColumns(ColumnHeaderAutoResizeStyle.ColumnContent)
@@ -159,12 +159,9 @@ Public Class BatchImagePath
 
     Private Sub bgwCopyFiles_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles bgwCopyFiles.DoWork
         ' Do the long-running work here
-        Dim barg1 As System.ComponentModel.BackgroundWorker
-        'Create BackgroundWorker object from sender
-        barg1 = CType(sender, System.ComponentModel.BackgroundWorker)
         ' Passing e lets the copy routine set Cancel. An exception thrown here arrives in
         ' RunWorkerCompleted as e.Error.
-        CaptureImagePath.CopyBatchImageFiles(e.Argument, barg1, e)
+        CaptureImagePath.CopyBatchImageFiles(e.Argument, sender, e)
     End Sub
 
     Private Sub bgwCopyFiles_ProgressChanged(sender As Object, e As System.ComponentModel.ProgressChangedEventArgs) Handles bgwCopyFiles.ProgressChanged
@@ -172,8 +169,7 @@ Public Class BatchImagePath
             ' Values outside the bar's 0-100 range throw. The catch logs them instead of stopping
             ' the copy.
             ProgressBar.Value = e.ProgressPercentage
-            Dim tmp As String = e.UserState
-            lblStatus.Text = "Finished Batch: " & tmp
+            lblStatus.Text = "Finished Batch: " & e.UserState
         Catch ex As Exception
             Debug.Print("Error in bgwCopyFiles_ProgressChanged: ")
             Debug.Print("    ProgressBar.Value=" & ProgressBar.Value & ", e.ProgressPercentage=" & e.ProgressPercentage)
