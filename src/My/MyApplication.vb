@@ -43,11 +43,11 @@ Namespace My
             ' installation.
             Try
                 Dim reg As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Kofax Image Products\Ascent Capture\3.0", False)
-                Dim verKey As Decimal = Decimal.Parse(reg.GetValue("CurrentVersion").ToString, Globalization.CultureInfo.InvariantCulture)
+                Dim captureVersion As Decimal = Decimal.Parse(reg.GetValue("CurrentVersion").ToString, Globalization.CultureInfo.InvariantCulture)
                 reg.Close()
-                Debug.Print("Detected Capture version " & verKey)
+                Debug.Print("Detected Capture version " & captureVersion)
 
-                If verKey < 7.5 Then
+                If captureVersion < 7.5 Then
                     MessageBox.Show("Ascent Capture 7.5 or later is required to run this utility." & vbLf & vbLf & "Application will close.", "Warning", _
                                     MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     shouldCancel = True
